@@ -383,9 +383,12 @@ namespace DeviceCommands
                 if (only_the_LDS_file_contents.Count < 5) {
                     return false; //ERROR - LDS file does not have enough commands.
                 }
-                // These header values are read but never checked. validfileversion is not called
-                // here.
+                // The file version must be one of validversions; the other header values are not
+                // checked.
                 fileversion = stripcomment(only_the_LDS_file_contents[0].ToString());
+                if (!validfileversion(fileversion)) {
+                    return false; //ERROR - LDS file version is not supported.
+                }
                 description = stripcomment(only_the_LDS_file_contents[1].ToString());
                 configversion = stripcomment(only_the_LDS_file_contents[2].ToString());
                 // Tabs are removed rather than turned into spaces, so tab-separated values would
