@@ -33,7 +33,7 @@ int ioctl(int fd, unsigned long request, ...)
     if (!real_ioctl)
         real_ioctl = (int (*)(int, unsigned long, ...))dlsym(RTLD_NEXT, "ioctl");
 
-    int result = real_ioctl(fd, request, arg);
+    int saved = errno, result = real_ioctl(fd, request, arg);
     int modem = request == TIOCMGET || request == TIOCMSET || request == TIOCMBIS || request == TIOCMBIC;
     if (result == 0 || !modem || !arg || !is_pty(fd))
         return result;
@@ -47,6 +47,6 @@ int ioctl(int fd, unsigned long request, ...)
         lines[fd] |= *bits;
     else
         lines[fd] &= ~*bits;
-    errno = 0;
+    errno = saved;
     return 0;
 }

@@ -1,5 +1,3 @@
-Imports DorlaNix
-
 ' Opens the logger that BMP5_LOGGER_FILE names, lists its tables with their fields and newest
 ' record, sets one Public value, sends the program file named on the command line and prints
 ' the address and DLL version.

@@ -1,5 +1,3 @@
-Imports DorlaNix
-
 Public Class DirectLoggerTests
     ' The stand-in reads BMP5_LOGGER_FILE from the native environment, which
     ' Environment.SetEnvironmentVariable does not change on Linux.
