@@ -147,18 +147,17 @@ static short next_piece(int *pointer, short *length)
     return 0;
 }
 
-/* True while the text of this call for this table is still being handed over. */
-static int continuing(int kind, int number)
+/* Starts the text of this call for this table, unless it is still being handed over; true when
+ * it starts. */
+static int begin(int kind, int number)
 {
-    return pending_pos >= 0 && pending_kind == kind && pending_table == number;
-}
-
-static void begin(int kind, int number)
-{
+    if (pending_pos >= 0 && pending_kind == kind && pending_table == number)
+        return 0;
     pending_kind = kind;
     pending_table = number;
     pending_pos = 0;
     pending[0] = 0;
+    return 1;
 }
 
 static void append(const char *text)
@@ -229,10 +228,9 @@ short GetDataHeader(short pakbus, short type, short number, int *pointer, short 
 {
     if (!reachable(pakbus, type))
         return 2;
-    if (!continuing(1, number)) {
-        if (number < 1 || number > ntables)
-            return 3;
-        begin(1, number);
+    if (number < 1 || number > ntables)
+        return 3;
+    if (begin(1, number)) {
         table_t *t = &tables[number - 1];
         char units[MAXF][VAL] = {{0}};
         append("\"TOA5\",\"");
@@ -249,10 +247,9 @@ short GetCommaData(short pakbus, short type, short number, short option, int *po
 {
     if (!reachable(pakbus, type))
         return 2;
-    if (!continuing(2, number)) {
-        if (number < 1 || number > ntables)
-            return 3;
-        begin(2, number);
+    if (number < 1 || number > ntables)
+        return 3;
+    if (begin(2, number)) {
         table_t *t = &tables[number - 1];
         for (int r = 0; r < t->nrecords; r++)
             append_row(t->values[r], t->nfields, "");

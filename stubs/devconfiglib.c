@@ -106,8 +106,6 @@ int devconfig_open_pakbus(const char *port, int baud_rate, int pakbus_address)
 {
     if (session)
         return -4;
-    if (!port || strchr(port, '/') || port[0] == '.')
-        return -1;
     snprintf(device_path, sizeof device_path, "%s/%s", folder(), port);
     if (!read_device())
         return -1;
@@ -161,10 +159,10 @@ int devconfig_set_setting(int setting_id, const char *value, int translate)
 
 int devconfig_make_summary(void)
 {
-    char *text = calloc(1, 1), line[64];
-    size_t size = 1;
     if (!session)
         return -5;
+    char *text = calloc(1, 1), line[64];
+    size_t size = 1;
     append(&text, &size, "<?xml version=\"1.0\"?>\n<settings>\n");
     for (int i = 0; i < nsettings; i++) {
         snprintf(line, sizeof line, "  <setting id=\"%d\">", settings[i].id);
