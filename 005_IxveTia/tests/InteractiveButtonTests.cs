@@ -1,4 +1,5 @@
 using System;
+using System.Diagnostics;
 using System.Drawing;
 using System.Reflection;
 using System.Windows.Forms;
@@ -6,7 +7,35 @@ using IxveTia;
 using Microsoft.VisualBasic.PowerPacks;
 using Xunit;
 
-public class InteractiveButtonTests : IDisposable
+// Starts an Xvfb display of the tests' own, so that they need no X server, DISPLAY or xauth from outside.
+public sealed class XvfbDisplay : IDisposable
+{
+    readonly Process xvfb = new Process { StartInfo = new ProcessStartInfo("Xvfb", "-displayfd 1 -ac -noreset -nolisten tcp -screen 0 1280x1024x24")
+        { UseShellExecute = false, RedirectStandardOutput = true, RedirectStandardError = true } };
+
+    public XvfbDisplay()
+    {
+        var errors = new System.Text.StringBuilder();
+        xvfb.ErrorDataReceived += (sender, e) => { lock (errors) errors.AppendLine(e.Data); };
+        xvfb.Start();
+        xvfb.BeginErrorReadLine();
+        string display = xvfb.StandardOutput.ReadLine();
+        if (string.IsNullOrEmpty(display))
+        {
+            xvfb.WaitForExit();
+            lock (errors) throw new InvalidOperationException("Xvfb did not start: " + errors);
+        }
+        Environment.SetEnvironmentVariable("DISPLAY", ":" + display.Trim());
+    }
+
+    public void Dispose()
+    {
+        xvfb.Kill();
+        xvfb.WaitForExit();
+    }
+}
+
+public class InteractiveButtonTests : IClassFixture<XvfbDisplay>, IDisposable
 {
     readonly Form form = new Form { ClientSize = new Size(400, 300), StartPosition = FormStartPosition.Manual, Location = new Point(0, 0) };
     readonly JALRIVIAInteractiveButton tile = new JALRIVIAInteractiveButton { Location = new Point(50, 50) };
