@@ -8,6 +8,8 @@ using Microsoft.VisualBasic.PowerPacks;
 using Xunit;
 
 // Starts an Xvfb display of the tests' own, so that they need no X server, DISPLAY or xauth from outside.
+// -noreset: Mono's WinForms connects, disconnects and connects again at start-up, and a server that
+// resets when its last client leaves can refuse that second connection.
 public sealed class XvfbDisplay : IDisposable
 {
     readonly Process xvfb = new Process { StartInfo = new ProcessStartInfo("Xvfb", "-displayfd 1 -ac -noreset -nolisten tcp -screen 0 1280x1024x24")
