@@ -18,14 +18,14 @@ public sealed class XvfbDisplay : IDisposable
     public XvfbDisplay()
     {
         var errors = new System.Text.StringBuilder();
-        xvfb.ErrorDataReceived += (sender, e) => { lock (errors) errors.AppendLine(e.Data); };
+        xvfb.ErrorDataReceived += (sender, e) => errors.AppendLine(e.Data);
         xvfb.Start();
         xvfb.BeginErrorReadLine();
         string display = xvfb.StandardOutput.ReadLine();
         if (string.IsNullOrEmpty(display))
         {
             xvfb.WaitForExit();
-            lock (errors) throw new InvalidOperationException("Xvfb did not start: " + errors);
+            throw new InvalidOperationException("Xvfb did not start: " + errors);
         }
         Environment.SetEnvironmentVariable("DISPLAY", ":" + display.Trim());
     }
