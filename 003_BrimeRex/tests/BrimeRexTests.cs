@@ -61,7 +61,7 @@ public class BrimeRexTests : IDisposable
     [Fact]
     public void OpensReopensAndCloses()
     {
-        Assert.True(Open());
+        Assert.True(port.Open(Near, 19200, 7, Parity.Even, StopBits.One));
         Assert.True(port.IsOpen());
         Assert.Equal(19200, port.CurrentBaud());
         Assert.True(port.ReOpenWithCurrentSettings(10));
