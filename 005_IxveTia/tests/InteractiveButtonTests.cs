@@ -112,6 +112,7 @@ public class InteractiveButtonTests : IClassFixture<XvfbDisplay>, IDisposable
     {
         tile.Size = new Size(300, 250);
         Assert.Equal(new Size(296, 246), Outline.Size);
+        Assert.Equal(tile.ClientRectangle, Child("shapeContainer1").Bounds);
         Assert.Equal(new Rectangle(8, 8, 284, 234), Child("picBG").Bounds);
         Assert.Equal(new Rectangle(8, 8, 284, 224), Child("picImage").Bounds);
         Assert.Equal(new Point(300 - Child("lblHotKey").Width, 250 - Child("lblHotKey").Height), Child("lblHotKey").Location);

@@ -1,6 +1,6 @@
 // Stand-in for the Microsoft.VisualBasic.PowerPacks shapes (not the real library): only the members
-// that the tile control uses. A ShapeContainer draws its visible shapes and raises each shape's
-// MouseEnter and MouseLeave as the pointer moves in and out of the shape's bounds.
+// that the tile control uses. A ShapeContainer fills its parent, draws its visible shapes and raises
+// each shape's MouseEnter and MouseLeave as the pointer moves in and out of the shape's bounds.
 using System;
 using System.Collections.Generic;
 using System.Drawing;
@@ -112,6 +112,7 @@ namespace Microsoft.VisualBasic.PowerPacks
             Shapes = new ShapeCollection(this);
             SetStyle(ControlStyles.SupportsTransparentBackColor | ControlStyles.OptimizedDoubleBuffer | ControlStyles.AllPaintingInWmPaint | ControlStyles.UserPaint, true);
             BackColor = Color.Transparent;
+            Dock = DockStyle.Fill;
         }
 
         public ShapeCollection Shapes { get; private set; }
