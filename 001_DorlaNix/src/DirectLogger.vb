@@ -157,7 +157,7 @@ Public Class DirectLogger
         If BMP5Simple.GetValue(PakBusAddr, TargetLoggerType, 1, "Public", VariableName, TempPointer, TempLength) = 0 Then
             VariableValue = BMP5Simple.StringFromPointer(TempPointer, TempLength)
             ReturnValue = True
-        ElseIf BMP5Simple.GetValue(PakBusAddr, TargetLoggerType, 1, "Public", VariableName, TempPointer, TempLength) = 0 Then
+        ElseIf BMP5Simple.GetValue(PakBusAddr, TargetLoggerType, 1, "Public", VariableName & "(1)", TempPointer, TempLength) = 0 Then
             VariableValue = BMP5Simple.StringFromPointer(TempPointer, TempLength)
             ReturnValue = True
         Else

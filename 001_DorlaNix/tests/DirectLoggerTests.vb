@@ -7,7 +7,7 @@ Public Class DirectLoggerTests
 
     Private Const Logger As String = "address 7" & vbLf & "device 3" & vbLf &
         "table Status" & vbLf & "fields OSVersion,UserFlag" & vbLf & "record CR1000.Std.32,0" & vbLf &
-        "table Public" & vbLf & "fields Setpoint,Mode" & vbLf & "record 2.5,auto" & vbLf &
+        "table Public" & vbLf & "fields Setpoint,Mode,Level(1)" & vbLf & "record 2.5,auto,4" & vbLf &
         "table Hourly" & vbLf & "fields TIMESTAMP,RECORD,AirTemp" & vbLf
 
     Private Function OpenLogger(Optional Records As Integer = 3) As DirectLogger
@@ -52,6 +52,8 @@ Public Class DirectLoggerTests
         Assert.False(Dl.GetValue("Nothing", "Hourly", Value))
         Assert.Equal("", Value)
         Assert.False(Dl.GetPublicValue("Nothing", Value))
+        Assert.True(Dl.GetPublicValue("Level", Value))
+        Assert.Equal("4", Value)
         Dl.PakBusAddress = 8
         Assert.False(Dl.GetValue("Mode", "Public", Value))
     End Sub
@@ -87,7 +89,7 @@ Public Class DirectLoggerTests
         Assert.Equal(3, Dl.GetFieldNumber(3, "airtemp"))
         Assert.Equal(-1, Dl.GetFieldNumber(3, "RH"))
         Assert.Equal("Mode", Dl.GetFieldName(2, 2))
-        Assert.Equal("", Dl.GetFieldName(2, 3))
+        Assert.Equal("", Dl.GetFieldName(2, 4))
         Assert.Null(Dl.GetTableDetails(4).TableName)
         Dl.ClosePort()
         Assert.Equal(0, Dl.GetNumberOfTables(True))
