@@ -105,9 +105,8 @@ namespace DeviceCommands
             if (newKVP.Key.Trim() != string.Empty) {
                 foreach (KeyValuePair<string,string> existingKVP in definedfields) {
                     // Only a key already found by load can be changed, and unknown keys are
-                    // silently dropped. Contains means "ADD" can replace the first stored key that
-                    // holds it, such as "ADDR".
-                    if (existingKVP.Key.Contains(newKVP.Key)) {
+                    // silently dropped.
+                    if (existingKVP.Key == newKVP.Key) {
                         ff = true;
                         definedfields.Remove(existingKVP);
                         break;
@@ -123,9 +122,8 @@ namespace DeviceCommands
 
         public string getfieldvalue(string KeyName) {
             foreach (KeyValuePair<string, string> KVP in definedfields) {
-                // The first key containing KeyName wins, so a short name can return the value of a
-                // longer field listed earlier. An unknown name gives an empty string.
-                if (KVP.Key.Contains(KeyName)) {
+                // An unknown name gives an empty string.
+                if (KVP.Key == KeyName) {
                     return KVP.Value;
                 }
             }
@@ -340,9 +338,7 @@ namespace DeviceCommands
                     string cf = sourcestring.Substring((oc[i] + 1), ((cc[i] - oc[i]) - 1));
                     bool ff = false;
                     foreach (KeyValuePair<string, string> KVP in definedfields) {
-                        // Key matching uses Contains, not equality. If "ADDR" is already stored, a
-                        // new field "ADD" is treated as present and never added.
-                        if (KVP.Key.Contains(cf)) {
+                        if (KVP.Key == cf) {
                             ff = true;
                             break;
                         }
@@ -391,14 +387,13 @@ namespace DeviceCommands
                 }
                 description = stripcomment(only_the_LDS_file_contents[1].ToString());
                 configversion = stripcomment(only_the_LDS_file_contents[2].ToString());
-                // Tabs are removed rather than turned into spaces, so tab-separated values would
-                // merge into one token.
-                splitinput = stripcomment(only_the_LDS_file_contents[3].ToString().Trim().Replace("\t", "")).Split(splitchar, StringSplitOptions.RemoveEmptyEntries);
+                // Tabs separate values as spaces do.
+                splitinput = stripcomment(only_the_LDS_file_contents[3].ToString().Trim().Replace("\t", " ")).Split(splitchar, StringSplitOptions.RemoveEmptyEntries);
 
                 if (!_append) {
-                    // The settings line must have four tokens, or this throws
-                    // IndexOutOfRangeException. An appended file keeps the serial settings of the
-                    // first file.
+                    // The settings line must have four tokens. An appended file keeps the serial
+                    // settings of the first file.
+                    if (splitinput.Length < 4) { return false; }
                     baudrate = splitinput[0];
                     databits = splitinput[1];
                     parity = splitinput[2];
@@ -406,7 +401,7 @@ namespace DeviceCommands
                 }
                 for (int i = 4; i < only_the_LDS_file_contents.Count; i++) {
                     splitinput = null;
-                    splitinput = stripcomment(only_the_LDS_file_contents[i].ToString().Trim().Replace("\t", "")).Split(splitchar, StringSplitOptions.RemoveEmptyEntries);
+                    splitinput = stripcomment(only_the_LDS_file_contents[i].ToString().Trim().Replace("\t", " ")).Split(splitchar, StringSplitOptions.RemoveEmptyEntries);
                     if (splitinput.Length < 2) {
                         return false;
                     }

@@ -36,6 +36,9 @@ public class CommandFileTests
         Assert.Equal("250", file.getcommand(2).CommandTimeout);
         Assert.Equal(new[] { "ADDR", "ID" }, file.getfieldlist().Select(f => f.Key));
         Assert.Equal(2, file.fieldcount);
+        Assert.True(file.load(Lds("01.00.02\nTabs\n1.0\n9600\t8\tE\t2\nCR\t1000\t41[ADDR]0d\t4f4b\n")));
+        Assert.Equal(("9600", "8", "E", "2"), (file.baudrate, file.databits, file.parity, file.stopbits));
+        Assert.Equal(("41[ADDR]0D", "4F4B"), (file.getcommand(0).Command, file.getcommand(0).Response));
     }
 
     [Fact]
@@ -74,6 +77,10 @@ public class CommandFileTests
         file.setfieldvalue(new KeyValuePair<string, string>("ID", "X"));
         Assert.True(file.allfieldshavevalues());
         Assert.Equal(new[] { "ADDR", "ID" }, file.getfieldlist().Select(f => f.Key).Order());
+        file = Loaded("CR 1000 41[ADDR]0D [ADD]\n");
+        file.setfieldvalue(new KeyValuePair<string, string>("ADD", "5"));
+        file.setfieldvalue(new KeyValuePair<string, string>("ADDR", "07"));
+        Assert.Equal(("A07\r", "5"), (file.GetDecodedCommandElement(0), file.GetDecodedCommandElement(0, CommandFile.CommandResponseType.response)));
     }
 
     [Fact]
@@ -86,6 +93,7 @@ public class CommandFileTests
         Assert.False(file.load(Lds(Header + "CO 1000 41[ADDR0D\n")));
         Assert.False(file.load(Lds(Header + "CO 1000 41[]0D\n")));
         Assert.False(file.load(Lds(Header.Replace("01.00.02", "09.09.09") + "CO 1000 41\n")));
+        Assert.False(file.load(Lds(Header.Replace(" 2\n", "\n") + "CO 1000 41\n")));
     }
 
     [Fact]
