@@ -23,7 +23,7 @@ static char device_path[4096];
 static setting_t settings[MAXS];     /* as the device holds them */
 static setting_t changes[MAXS];      /* set in this session and not yet committed */
 static int nsettings, nchanges;
-static char *buffer;                 /* the shared buffer that devconfig_get_buffer copies */
+static char *buffer;                 /* the shared buffer that devconfig_get_buffer hands out */
 
 static void set_buffer(const char *text)
 {
@@ -121,7 +121,9 @@ int devconfig_open(const char *port, int baud_rate)
 
 char *devconfig_get_buffer(unsigned buff_len)
 {
-    return strdup(buffer ? buffer : "");
+    if (!buffer)
+        set_buffer("");
+    return buffer;
 }
 
 int devconfig_refresh(void)

@@ -207,7 +207,6 @@ namespace devconfiglibClr
                     // in between would change what is read here.
                     IntPtr str = devconfigcalls.devconfig_get_buffer(0);
                     _result.value = Marshal.PtrToStringAnsi(str);
-                    Marshal.FreeHGlobal(str);
                 }
             }
             catch (Exception eX)
