@@ -107,10 +107,13 @@ namespace IxveTia
             set
             {
                 _AccentColor = value;
-                picBG.BackColor = value;
-                picImage.BackColor = value;
-                rectangleShape1.BorderColor = value;
-                lblCaption.BackColor = value;
+                if (Enabled)
+                {
+                    picBG.BackColor = value;
+                    picImage.BackColor = value;
+                    rectangleShape1.BorderColor = value;
+                    lblCaption.BackColor = value;
+                }
             }
         }
 
@@ -127,7 +130,10 @@ namespace IxveTia
             set
             {
                 _TextColor = value;
-                lblCaption.ForeColor = value;
+                if (Enabled)
+                {
+                    lblCaption.ForeColor = value;
+                }
             }
         }
 
