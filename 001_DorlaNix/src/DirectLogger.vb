@@ -87,17 +87,17 @@ Public Class DirectLogger
         'First, parse the string, then break it into substrings
         Dim strReturn() As String = Nothing
 
-        ' True means outside a qualified section. Qualifier characters are never copied into the
-        ' output, and delimiters inside a qualified section stay part of the field.
-        Dim blnInArray As Boolean = True
+        ' Qualifier characters are never copied into the output, and delimiters inside a
+        ' qualified section stay part of the field.
+        Dim blnOutsideQualifier As Boolean = True
         Dim strTemp As String = ""
 
         For Each chrCurrentChar As Char In strSource
             Select Case chrCurrentChar
                 Case strQualifier
-                    blnInArray = Not blnInArray
+                    blnOutsideQualifier = Not blnOutsideQualifier
                 Case strDelimiter
-                    If blnInArray Then
+                    If blnOutsideQualifier Then
                         'If we're not between quotes, this delimeter starts a new field
                         If strReturn Is Nothing Then
                             ReDim strReturn(0)
@@ -627,7 +627,7 @@ Public Class DirectLogger
             Return CType(tmpstr.Remove(tmpstr.Length - 1, 1), Short)
         Else
             'For some reason the get PakBus address call failed
-            Return CType(-1, Short)
+            Return -1
         End If
 
     End Function
