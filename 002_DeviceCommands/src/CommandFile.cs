@@ -101,18 +101,18 @@ namespace DeviceCommands
         }
 
         public void setfieldvalue(KeyValuePair<string,string> newKVP) {
-            bool ff = false;
+            bool found = false;
             if (newKVP.Key.Trim() != string.Empty) {
                 foreach (KeyValuePair<string,string> existingKVP in definedfields) {
                     // Only a key already found by load can be changed, and unknown keys are
                     // silently dropped.
                     if (existingKVP.Key == newKVP.Key) {
-                        ff = true;
+                        found = true;
                         definedfields.Remove(existingKVP);
                         break;
                     }
                 }
-                if (ff) {
+                if (found) {
                     // The updated pair goes to the end of the list, so setting values reorders
                     // getfieldlist.
                     definedfields.Add(newKVP);
@@ -175,14 +175,12 @@ namespace DeviceCommands
 
         private string stripcomment(string stroriginal) {
             int i;
-            string strreturn;
             // An apostrophe starts a comment anywhere in a line, so no quoted value can contain
             // one.
             i = stroriginal.IndexOf("'", 0);
             if (i == -1) return stroriginal;
             if (i == 0) return string.Empty;
-            strreturn = stroriginal.Substring(0, i);
-            return strreturn;
+            return stroriginal.Substring(0, i);
         }
 
         private static string hexcommandtoascii(string strhexcommand) {
@@ -190,18 +188,18 @@ namespace DeviceCommands
             if (strhexcommand.Length > 0) {
                 // Converts hex to ASCII except what is contained inside [...] tags
                 //    which should remain hex already.
-                bool lf = false;
+                bool infield = false;
                 string temp = string.Empty;
                 for (int i = 0; i < strhexcommand.Length; i++) {
                     if (strhexcommand.Substring(i, 1) == "[") {
                         strreturn += strhexcommand.Substring(i, 1);
                         temp = string.Empty;
-                        lf = true;
+                        infield = true;
                     } else if (strhexcommand.Substring(i, 1) == "]") {
                         strreturn += strhexcommand.Substring(i, 1);
                         temp = string.Empty;
-                        lf = false;
-                    } else if (lf) {            // Add chars between [] tags as is.
+                        infield = false;
+                    } else if (infield) {            // Add chars between [] tags as is.
                         strreturn += strhexcommand.Substring(i, 1);
                     } else {            // Convert hex to ASCII outside of [] tags.
                         temp += strhexcommand.Substring(i, 1);
@@ -336,14 +334,14 @@ namespace DeviceCommands
                 // difference also fails here instead of reaching Substring.
                 if ((cc[i] - oc[i]) > 1) {
                     string cf = sourcestring.Substring((oc[i] + 1), ((cc[i] - oc[i]) - 1));
-                    bool ff = false;
+                    bool found = false;
                     foreach (KeyValuePair<string, string> KVP in definedfields) {
                         if (KVP.Key == cf) {
-                            ff = true;
+                            found = true;
                             break;
                         }
                     }
-                    if (!ff) {
+                    if (!found) {
                         definedfields.Add(new KeyValuePair<string, string>(cf, string.Empty));
                     }
                 } else {
