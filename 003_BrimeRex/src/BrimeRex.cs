@@ -204,10 +204,9 @@ namespace BrimeRex
         {
             try
             {
-                int Length = this.WorkingSerialPort.BytesToRead;
                 // Reads only as many bytes as are already buffered, so it returns an empty array
                 // when nothing has arrived; null means an error.
-                return this.ClientBinaryReader.ReadBytes(Length);
+                return this.ClientBinaryReader.ReadBytes(this.WorkingSerialPort.BytesToRead);
             }
             catch (Exception)
             {
