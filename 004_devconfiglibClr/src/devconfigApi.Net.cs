@@ -144,9 +144,9 @@ namespace devconfiglibClr
     
         public static int open(String portname, int baudrate)
         {
-            // Stays 0 (unknown_error) if the native call throws, because the catch below swallows
-            // the exception.
-            int returnCode = 0;
+            // Stays unknown_error if the native call throws, because the catch below swallows the
+            // exception.
+            int returnCode = (int)returntype.unknown_error;
             try
             {
                 // The port name is copied into unmanaged memory as a null-terminated ANSI string.
@@ -171,7 +171,7 @@ namespace devconfiglibClr
         /// </summary>
         public static int open(String portname, int baudrate, int pakbusaddress)
         {
-            int returnCode = 0;
+            int returnCode = (int)returntype.unknown_error;
             try
             {
                 IntPtr ptr = Marshal.StringToHGlobalAnsi(portname);
@@ -194,19 +194,18 @@ namespace devconfiglibClr
         public static result getsetting(int setting_id, int translate = 0)
         {
             result _result = new result();
-            _result.returncode = 0;
+            _result.returncode = (int)returntype.unknown_error;
             _result.value = string.Empty;
             try
             {
                 _result.returncode = devconfigcalls.devconfig_get_setting(setting_id, translate);
                 // The buffer is read only after success, because it holds the requested setting
                 // only once devconfig_get_setting has filled it.
-                if (_result.returncode == 1)
+                if (_result.returncode == (int)returntype.success)
                 {
                     // Must come right after devconfig_get_setting. Another buffer-producing call
                     // in between would change what is read here.
-                    IntPtr str = devconfigcalls.devconfig_get_buffer(0);
-                    _result.value = Marshal.PtrToStringAnsi(str);
+                    _result.value = Marshal.PtrToStringAnsi(devconfigcalls.devconfig_get_buffer(0));
                 }
             }
             catch (Exception eX)
@@ -221,7 +220,7 @@ namespace devconfiglibClr
         /// </summary>
         public static int setsetting(int setting_id, string setting_value, int translate = 0)
         {
-            int returnCode = 0;
+            int returnCode = (int)returntype.unknown_error;
             try
             {
                 IntPtr ptr = Marshal.StringToHGlobalAnsi(setting_value);
@@ -276,9 +275,8 @@ namespace devconfiglibClr
             string valuestring = string.Empty;
             try
             {
-                IntPtr refreshed_settings = devconfigcalls.devconfig_get_buffer(0);
                 // The pointer from the library is read here but not freed.
-                valuestring = Marshal.PtrToStringAnsi(refreshed_settings);
+                valuestring = Marshal.PtrToStringAnsi(devconfigcalls.devconfig_get_buffer(0));
             }
             catch (Exception)
             {
