@@ -480,7 +480,7 @@ Public Class DirectLogger
             End If
         End If
 
-        Return IIf(DefinedTables Is Nothing, 0, DefinedTables.GetUpperBound(0) + 1)
+        Return If(DefinedTables Is Nothing, 0, DefinedTables.GetUpperBound(0) + 1)
 
     End Function
 

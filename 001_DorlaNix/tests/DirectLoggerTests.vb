@@ -93,6 +93,7 @@ Public Class DirectLoggerTests
         Assert.Null(Dl.GetTableDetails(4).TableName)
         Dl.ClosePort()
         Assert.Equal(0, Dl.GetNumberOfTables(True))
+        Assert.Equal(0, Dl.GetNumberOfTables(False))
     End Sub
 
     <Fact>
